@@ -79,11 +79,11 @@ Partial Public Class DBClass
                 If ErrorDescription <> "" Then
                     Return DatabaseStateType.DatabaseInvalid
                 End If
-                If ApplicationName = ApplicationNameType.TimePortraitBOS Then
+                If ApplicationName = ApplicationNameType.SeltaZoBOS Then
                     requiredVersion = bosVersion
-                ElseIf ApplicationName = ApplicationNameType.TimePortraitClient Then
+                ElseIf ApplicationName = ApplicationNameType.SeltaZoClient Then
                     requiredVersion = clientVersion
-                ElseIf ApplicationName = ApplicationNameType.TimePortraitClient Then
+                ElseIf ApplicationName = ApplicationNameType.SeltaZoClient Then
                     requiredVersion = "1.4.6"
                 End If
                 ' The version checks return before the table scan, so an out-of-date result is

@@ -9,9 +9,11 @@ Public Class Logger
     End Enum
 
     Public Sub LogEvent(ByVal Message As String, ByVal EventCategory As EventCategoryType)
+        GeneralFuncs.LogEvent(Message)
     End Sub
 
     Public Sub LogEvent(ByVal ex As System.Exception)
+        GeneralFuncs.LogEvent(ex, False)
     End Sub
 
 End Class
