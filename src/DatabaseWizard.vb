@@ -229,7 +229,8 @@ Partial Public Class DatabaseWizard
 		btnNext.Enabled = True
 		btnBack.Visible = True
 		btnBack.Enabled = (previousSteps.Count > 0)
-		lblStep.Text = String.Format("Step {0} of 7", Math.Max(CInt(theStep) - 1, 1))
+		' Steps 2a and 2b are both step 2.
+		lblStep.Text = String.Format("Step {0} of 7", If(theStep <= WizardStep.AccessDatabase, CInt(theStep), CInt(theStep) - 1))
 
 		Select Case theStep
 			Case WizardStep.DatabaseType
