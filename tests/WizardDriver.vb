@@ -58,6 +58,43 @@ Friend Module WizardDriver
         ClickNext(wizard)
     End Sub
 
+    ''' <summary>
+    ''' Waits while the work of step 6 runs; True where the wizard went on to step 7.
+    ''' </summary>
+    Friend Function WaitForWork(ByVal wizard As DatabaseWizard) As Boolean
+        Dim deadline As DateTime = DateTime.Now.AddMinutes(2)
+        Dim working As String = wizard.lblDetails.Text
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop Until wizard.lblDetails.Text <> working OrElse DateTime.Now > deadline
+        Application.DoEvents()
+        Return wizard.btnInstallBOS.Visible
+    End Function
+
+    ''' <summary>
+    ''' Closes the message box that ModelessMessageBox opened on its own thread, and gives its text.
+    ''' </summary>
+    Friend Function CloseMessageBox() As String
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(20)
+        Do
+            For Each openForm As Form In Application.OpenForms
+                If openForm.GetType.Name.Contains("MessageBox") Then
+                    Dim shown As Form = openForm
+                    Dim text As String = ""
+                    shown.Invoke(New MethodInvoker(Sub()
+                                                       text = shown.Text
+                                                       shown.Close()
+                                                   End Sub))
+                    Return text
+                End If
+            Next
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop Until DateTime.Now > deadline
+        Return Nothing
+    End Function
+
     Friend Function TempFile(ByVal name As String) As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "wizardtests-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(folder)
