@@ -205,6 +205,8 @@ Partial Public Class DatabaseWizard
 		lblRadPlaceHolder.Visible = False
 		lblBakActionPlaceHolder.Visible = False
 		lbProgress.ItemHeight = ImageList1.ImageSize.Height + 2
+		txtAuthPWDUser.PasswordChar = "*"c
+		txtAuthPWDDBA.PasswordChar = "*"c
 		rad1.Text = DBOptionsTypeAccess
 		rad2.Text = DBOptionsTypeMSSQL
 		LoadSettings()

@@ -37,6 +37,13 @@ Friend Module DBClassAccess
     End Sub
 
     ''' <summary>
+    ''' A new database, made by CreateDatabase as the wizard makes it.
+    ''' </summary>
+    Friend Sub CreateNew(ByVal db As DBClass)
+        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+    End Sub
+
+    ''' <summary>
     ''' A 1.4.5 database, as CreateTimePortraitDB1_4_5 makes it, holding a task with an account code.
     ''' </summary>
     Friend Sub CreateVersion1_4_5(ByVal db As DBClass)
@@ -44,6 +51,52 @@ Friend Module DBClassAccess
         Assert.Equal("", CStr(CallPrivate(db, "CreateTimePortraitDB1_4_5", New Object() {"Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"})))
         Execute(db, "INSERT INTO tableAccountCodes (AccountCode_Code, AccountCode_Name) VALUES ('AC7', 'Account seven')")
         Execute(db, "INSERT INTO tableTask (TaskName, AccountCode, StartDate, Active) VALUES ('Task one', 1, '1/1/2020 00:00', 1)")
+    End Sub
+
+    Friend Function JetDB(ByVal fileName As String, Optional ByVal password As String = "") As DBClass
+        Dim db As New DBClass
+        db.SelectedDBConnectionType = DBConnectionType.JetDB
+        db.JetDBPath = fileName
+        db.JetDBPassword = password
+        Return db
+    End Function
+
+    ''' <summary>
+    ''' A SQL Server database on the stand-in, with SQL Server Authentication as the login "wizard".
+    ''' </summary>
+    Friend Function SqlDB(ByVal database As String, Optional ByVal password As String = "wizard") As DBClass
+        Dim db As New DBClass
+        db.SelectedDBConnectionType = DBConnectionType.MSSqlDB
+        db.MSSqlServer = "127.0.0.1"
+        db.MSSqlDatabase = database
+        db.MSSQLAuthenticationDBASameAsUser = True
+        db.MSSQLAuthenticationUser = MSSQLAuthenticationType.SQLServer
+        db.MSSQLAuthenticationDBA = MSSQLAuthenticationType.SQLServer
+        db.MSSQLUserIDUser = "wizard"
+        db.MSSQLUserIDDBA = "wizard"
+        db.MSSQLPasswordUser = password
+        db.MSSQLPasswordDBA = password
+        Return db
+    End Function
+
+    Friend Function NewDatabaseName() As String
+        Return "WizardTest" & Guid.NewGuid.ToString("N").Substring(0, 8)
+    End Function
+
+    ''' <summary>
+    ''' After the 1.4.6 update of CreateVersion1_4_5's database: the account code is category 1 of
+    ''' tableCat1, linked to its task in tableTaskCat1, and tableAccountCodes is gone.
+    ''' </summary>
+    Friend Sub AssertAccountCodesMoved(ByVal db As DBClass)
+        Assert.Equal(DatabaseStateType.DatabasePopulated, State(db))
+        Assert.Equal("1.4.6", db.DatabaseVersion)
+        Dim category As DataTable = Query(db, "SELECT Cat_ID, ShortName FROM tableCat1 WHERE Cat_ID > 0")
+        Assert.Equal(1, category.Rows.Count)
+        Assert.Equal("AC7", category.Rows(0)("ShortName"))
+        Dim link As DataTable = Query(db, "SELECT tableTask.TaskName, tableTaskCat1.Cat_ID FROM tableTask INNER JOIN tableTaskCat1 ON tableTask.Task_ID = tableTaskCat1.Task_ID")
+        Assert.Equal("Task one", link.Rows(0)(0))
+        Assert.Equal(1, Convert.ToInt32(link.Rows(0)(1)))
+        Assert.Throws(Of Exception)(Function() Query(db, "SELECT count(*) FROM tableAccountCodes"))
     End Sub
 
     Friend Function State(ByVal db As DBClass, Optional ByRef errorDescription As String = "") As DatabaseStateType

@@ -5,19 +5,11 @@ Imports System.IO
 ''' </summary>
 Public Class JetDatabaseTests
 
-    Private Function JetDB(ByVal fileName As String, Optional ByVal password As String = "") As DBClass
-        Dim db As New DBClass
-        db.SelectedDBConnectionType = DBConnectionType.JetDB
-        db.JetDBPath = fileName
-        db.JetDBPassword = password
-        Return db
-    End Function
-
     <Fact>
     Public Sub CreateDatabaseMakesAnAlmostEmptyFileThatOnlyItsPasswordOpens()
         Dim fileName As String = TempFile("created.mdb")
         Dim db As DBClass = JetDB(fileName, "pw")
-        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+        CreateNew(db)
         Assert.True(File.Exists(fileName))
         Assert.Equal(DatabaseStateType.DatabaseAlmostEmpty, State(db))
         Assert.Equal("1.4.6", db.DatabaseVersion)
@@ -38,7 +30,7 @@ Public Class JetDatabaseTests
     Public Sub BackupRestoreAndDrop()
         Dim fileName As String = TempFile("backedup.mdb")
         Dim db As DBClass = JetDB(fileName)
-        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+        CreateNew(db)
         Dim backup As String = fileName & ".bak"
         File.WriteAllText(backup, "in use")
         Assert.Contains("already in use", db.BackupDatabase(backup))
@@ -59,15 +51,7 @@ Public Class JetDatabaseTests
         CreateVersion1_4_5(db)
         Assert.Equal(DatabaseStateType.DatabaseOutOfDate, State(db))
         Assert.Equal("", db.UpdateDatabase(AddItem, UpdateItem))
-        Assert.Equal(DatabaseStateType.DatabasePopulated, State(db))
-        Assert.Equal("1.4.6", db.DatabaseVersion)
-        Dim category As DataTable = Query(db, "SELECT Cat_ID, ShortName, LongName FROM tableCat1 WHERE Cat_ID > 0")
-        Assert.Equal(1, category.Rows.Count)
-        Assert.Equal("AC7", category.Rows(0)("ShortName"))
-        Dim link As DataTable = Query(db, "SELECT tableTask.TaskName, tableTaskCat1.Cat_ID FROM tableTask INNER JOIN tableTaskCat1 ON tableTask.Task_ID = tableTaskCat1.Task_ID")
-        Assert.Equal("Task one", link.Rows(0)(0))
-        Assert.Equal(1, Convert.ToInt32(link.Rows(0)(1)))
-        Assert.Throws(Of Exception)(Function() Query(db, "SELECT count(*) FROM tableAccountCodes"))
+        AssertAccountCodesMoved(db)
     End Sub
 
 End Class

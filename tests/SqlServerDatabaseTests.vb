@@ -6,31 +6,11 @@ Imports System.IO
 ''' </summary>
 Public Class SqlServerDatabaseTests
 
-    Friend Shared Function SqlDB(ByVal database As String, Optional ByVal password As String = "wizard") As DBClass
-        Dim db As New DBClass
-        db.SelectedDBConnectionType = DBConnectionType.MSSqlDB
-        db.MSSqlServer = "127.0.0.1"
-        db.MSSqlDatabase = database
-        db.MSSQLAuthenticationDBASameAsUser = True
-        For Each authentication As String In New String() {"User", "DBA"}
-            GetType(DBClass).GetField("MSSQLAuthentication" & authentication, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(db, MSSQLAuthenticationType.SQLServer)
-        Next
-        db.MSSQLUserIDUser = "wizard"
-        db.MSSQLUserIDDBA = "wizard"
-        db.MSSQLPasswordUser = password
-        db.MSSQLPasswordDBA = password
-        Return db
-    End Function
-
-    Friend Shared Function NewName() As String
-        Return "WizardTest" & Guid.NewGuid.ToString("N").Substring(0, 8)
-    End Function
-
     <Fact>
     Public Sub CreateDatabaseIsAlmostEmptyUntilWorkIsRecorded()
-        Dim db As DBClass = SqlDB(NewName())
+        Dim db As DBClass = SqlDB(NewDatabaseName())
         Assert.False(db.DatabaseExists())
-        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+        CreateNew(db)
         Assert.True(db.DatabaseExists())
         Assert.Equal(DatabaseStateType.DatabaseAlmostEmpty, State(db))
         Assert.Equal("1.4.6", db.DatabaseVersion)
@@ -43,8 +23,8 @@ Public Class SqlServerDatabaseTests
 
     <Fact>
     Public Sub RestoreBringsTheBackedUpRowsBack()
-        Dim db As DBClass = SqlDB(NewName())
-        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+        Dim db As DBClass = SqlDB(NewDatabaseName())
+        CreateNew(db)
         Dim backup As String = TempFile("sqlserver")
         Assert.Equal("", db.BackupDatabase(backup))
         Assert.True(File.Exists(backup & ".BAK"))
@@ -56,19 +36,11 @@ Public Class SqlServerDatabaseTests
 
     <Fact>
     Public Sub UpdateMovesAccountCodesIntoCategoryOne()
-        Dim db As DBClass = SqlDB(NewName())
+        Dim db As DBClass = SqlDB(NewDatabaseName())
         CreateVersion1_4_5(db)
         Assert.Equal(DatabaseStateType.DatabaseOutOfDate, State(db))
         Assert.Equal("", db.UpdateDatabase(AddItem, UpdateItem))
-        Assert.Equal(DatabaseStateType.DatabasePopulated, State(db))
-        Assert.Equal("1.4.6", db.DatabaseVersion)
-        Dim category As DataTable = Query(db, "SELECT Cat_ID, ShortName FROM tableCat1 WHERE Cat_ID > 0")
-        Assert.Equal(1, category.Rows.Count)
-        Assert.Equal("AC7", category.Rows(0)("ShortName"))
-        Dim link As DataTable = Query(db, "SELECT tableTask.TaskName, tableTaskCat1.Cat_ID FROM tableTask INNER JOIN tableTaskCat1 ON tableTask.Task_ID = tableTaskCat1.Task_ID")
-        Assert.Equal("Task one", link.Rows(0)(0))
-        Assert.Equal(1, Convert.ToInt32(link.Rows(0)(1)))
-        Assert.Throws(Of Exception)(Function() Query(db, "SELECT count(*) FROM tableAccountCodes"))
+        AssertAccountCodesMoved(db)
         Assert.Equal("", db.SQLDropDatabase())
     End Sub
 

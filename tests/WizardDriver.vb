@@ -63,11 +63,10 @@ Friend Module WizardDriver
     ''' </summary>
     Friend Function WaitForWork(ByVal wizard As DatabaseWizard) As Boolean
         Dim deadline As DateTime = DateTime.Now.AddMinutes(2)
-        Dim working As String = wizard.lblDetails.Text
         Do
             Application.DoEvents()
             Threading.Thread.Sleep(20)
-        Loop Until wizard.lblDetails.Text <> working OrElse DateTime.Now > deadline
+        Loop Until wizard.lblDetails.Text <> "The database is being set up." OrElse DateTime.Now > deadline
         Application.DoEvents()
         Return wizard.btnInstallBOS.Visible
     End Function

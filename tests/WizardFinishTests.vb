@@ -13,11 +13,7 @@ Public Class WizardFinishTests
     <Fact>
     Public Sub InstallClientStartsTheSetupBesideTheWizardAndFinishCloses()
         Dim fileName As String = TempFile("current.mdb")
-        Dim db As New DBClass
-        db.SelectedDBConnectionType = DBConnectionType.JetDB
-        db.JetDBPath = fileName
-        db.JetDBPassword = ""
-        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+        CreateNew(JetDB(fileName))
         Dim report As String = Path.Combine(ProgramFolder, "ClientSetup.log")
         File.Delete(report)
         Dim wizard As DatabaseWizard = OpenWizard()

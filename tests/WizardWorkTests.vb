@@ -10,16 +10,8 @@ Public Class WizardWorkTests
         File.Delete(SettingsFile)
     End Sub
 
-    Private Shared Function JetDB(ByVal fileName As String) As DBClass
-        Dim db As New DBClass
-        db.SelectedDBConnectionType = DBConnectionType.JetDB
-        db.JetDBPath = fileName
-        db.JetDBPassword = ""
-        Return db
-    End Function
-
     Private Shared Sub CreateWithTask(ByVal db As DBClass)
-        Assert.Equal("", db.CreateDatabase(AddItem, UpdateItem, "Ada", "Admin", "ADA", "DOMAIN", "example.org", "smtp.example.org"))
+        CreateNew(db)
         Execute(db, "INSERT INTO tableTask (TaskName, StartDate, Active) VALUES ('Old task', '1/1/2020 00:00', 1)")
     End Sub
 
@@ -44,8 +36,8 @@ Public Class WizardWorkTests
 
     <Fact>
     Public Sub OldSQLServerDatabaseIsBackedUpAndUpdated()
-        Dim name As String = SqlServerDatabaseTests.NewName()
-        Dim db As DBClass = SqlServerDatabaseTests.SqlDB(name)
+        Dim name As String = NewDatabaseName()
+        Dim db As DBClass = SqlDB(name)
         CreateVersion1_4_5(db)
         Dim backup As String = TempFile("old")
         Using wizard As DatabaseWizard = OpenWizard()
@@ -57,7 +49,7 @@ Public Class WizardWorkTests
             Assert.True(WaitForWork(wizard))
         End Using
         Assert.True(File.Exists(backup & ".BAK"))
-        db = SqlServerDatabaseTests.SqlDB(name)
+        db = SqlDB(name)
         Assert.Equal("1.4.6", db.DatabaseVersion)
         Assert.Equal("Task one", Query(db, "SELECT TaskName FROM tableTask").Rows(0)(0))
         Assert.Equal("", db.SQLDropDatabase())
