@@ -39,13 +39,17 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Overrides Function ExecuteScalar() As Object
-            Return JetSql.Scalar(theConnection.Inner, JetSql.Translate(theConnection.Inner, CommandText))
+            Return Prepared().ExecuteScalar()
         End Function
 
         Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As Common.DbDataReader
+            Return Prepared().ExecuteReader(behavior)
+        End Function
+
+        Private Function Prepared() As SqliteCommand
             Inner.Connection = theConnection.Inner
             Inner.CommandText = JetSql.Translate(theConnection.Inner, CommandText)
-            Return Inner.ExecuteReader(behavior)
+            Return Inner
         End Function
 
         Public Overrides Sub Cancel()
