@@ -101,7 +101,7 @@ Partial Public Class DatabaseWizard
 	Private Const SettingsSection As String = "Database"
 
 	Friend theDBClass As New DBClass
-	Friend theXMLSettings As XMLSettings
+	Private theXMLSettings As XMLSettings
 	Private theLogger As New Logger
 	Private currentStep As WizardStep = WizardStep.DatabaseType
 	Private previousSteps As New Stack
@@ -124,7 +124,7 @@ Partial Public Class DatabaseWizard
 		End Get
 	End Property
 
-	Friend ReadOnly Property SettingsFileName() As String
+	Private ReadOnly Property SettingsFileName() As String
 		Get
 			Return IO.Path.Combine(ProgramFolder, GeneralFuncs.ProductName & ".xml")
 		End Get
