@@ -264,23 +264,11 @@ Partial Public Class DatabaseWizard
 			Case WizardStep.Administrator
 				lblHeading.Text = "Administrator"
 				lblDetails.Text = "Enter the administrator of the new database."
-				lbl1.Text = "First name:"
-				lbl2.Text = "Last name:"
-				lbl3.Text = "User name:"
-				txt1.Text = strFirstName
-				txt2.Text = strLastName
-				txt3.Text = strUserName
-				ShowControls(lbl1, txt1, lbl2, txt2, lbl3, txt3)
+				ShowTextFields("First name:", strFirstName, "Last name:", strLastName, "User name:", strUserName)
 			Case WizardStep.Defaults
 				lblHeading.Text = "Defaults"
 				lblDetails.Text = "Enter the defaults of the new database."
-				lbl1.Text = "Windows domain:"
-				lbl2.Text = "Email domain:"
-				lbl3.Text = "SMTP server:"
-				txt1.Text = strWindowsDomain
-				txt2.Text = strEmailDomain
-				txt3.Text = strSMTPServer
-				ShowControls(lbl1, txt1, lbl2, txt2, lbl3, txt3)
+				ShowTextFields("Windows domain:", strWindowsDomain, "Email domain:", strEmailDomain, "SMTP server:", strSMTPServer)
 			Case WizardStep.Progress
 				lblHeading.Text = "Progress"
 				lblDetails.Text = "The database is being set up."
@@ -292,6 +280,19 @@ Partial Public Class DatabaseWizard
 				btnBack.Visible = False
 				ShowControls(btnInstallBOS, btnInstallClient)
 		End Select
+	End Sub
+
+	''' <summary>
+	''' Steps 4 and 5: three text boxes, each with its caption and value.
+	''' </summary>
+	Private Sub ShowTextFields(ByVal caption1 As String, ByVal value1 As String, ByVal caption2 As String, ByVal value2 As String, ByVal caption3 As String, ByVal value3 As String)
+		lbl1.Text = caption1
+		lbl2.Text = caption2
+		lbl3.Text = caption3
+		txt1.Text = value1
+		txt2.Text = value2
+		txt3.Text = value3
+		ShowControls(lbl1, txt1, lbl2, txt2, lbl3, txt3)
 	End Sub
 
 	Private Sub ShowControls(ByVal ParamArray stepControls() As Control)

@@ -47,6 +47,13 @@ Namespace Global.System.Data.OleDb
             End Using
         End Function
 
+        ''' <summary>
+        ''' The CREATE TABLE statement that SQLite keeps for a table, or "" where there is none.
+        ''' </summary>
+        Private Shared Function TableSql(ByVal connection As SqliteConnection, ByVal table As String) As String
+            Return CStr(Scalar(connection, "SELECT sql FROM sqlite_master WHERE type = 'table' AND name = '" & table.Replace("'", "''") & "' COLLATE NOCASE")) & ""
+        End Function
+
         Private Shared Function Unbracket(ByVal name As String) As String
             Return name.Trim.TrimStart("["c).TrimEnd("]"c)
         End Function
@@ -64,7 +71,7 @@ Namespace Global.System.Data.OleDb
             Dim table As String = Unbracket(alter.Groups(1).Value)
             Dim name As String = Unbracket(alter.Groups(4).Value)
             Dim definition As String = alter.Groups(5).Value
-            Dim create As Match = Regex.Match(CStr(Scalar(connection, "SELECT sql FROM sqlite_master WHERE type = 'table' AND name = '" & table.Replace("'", "''") & "' COLLATE NOCASE")) & "", "^\s*CREATE\s+TABLE\s+" & TableName & "\s*\((.*)\)\s*$", Options)
+            Dim create As Match = Regex.Match(TableSql(connection, table), "^\s*CREATE\s+TABLE\s+" & TableName & "\s*\((.*)\)\s*$", Options)
             If Not create.Success Then Throw New InvalidOperationException(String.Format("The table '{0}' does not exist.", table))
             table = Unbracket(create.Groups(1).Value)
             Dim items As List(Of String) = SplitTopLevel(create.Groups(2).Value)
@@ -106,8 +113,7 @@ Namespace Global.System.Data.OleDb
             End If
             Dim insert As Match = Regex.Match(sql, "^\s*INSERT\s+INTO\s+" & TableName & "\s*\(([^)]*)\)\s*VALUES\s*\(", Options)
             If insert.Success Then
-                Dim tableSql As String = CStr(Scalar(connection, "SELECT sql FROM sqlite_master WHERE type = 'table' AND name = '" & Unbracket(insert.Groups(1).Value).Replace("'", "''") & "' COLLATE NOCASE")) & ""
-                Dim identity As Match = Regex.Match(tableSql, "\[?(\w+)\]?\s+INTEGER\s+/\*IDENTITY\((-?\d+),(-?\d+)\)\*/", RegexOptions.IgnoreCase)
+                Dim identity As Match = Regex.Match(TableSql(connection, Unbracket(insert.Groups(1).Value)), "\[?(\w+)\]?\s+INTEGER\s+/\*IDENTITY\((-?\d+),(-?\d+)\)\*/", RegexOptions.IgnoreCase)
                 If identity.Success AndAlso identity.Groups(2).Value <> "1" AndAlso ColumnIndex(New List(Of String)(insert.Groups(2).Value.Split(","c)), identity.Groups(1).Value) < 0 Then
                     Dim column As String = "[" & identity.Groups(1).Value & "]"
                     Return String.Format("INSERT INTO {0} ({1}, {2}) VALUES ((SELECT CASE WHEN MAX({1}) IS NULL THEN {3} ELSE MAX({1}) + {4} END FROM {0}), {5}", _

@@ -87,6 +87,7 @@ Friend NotInheritable Class TSql
     ''' </summary>
     Friend Shared Sub Execute(ByVal session As TdsSession, ByVal statement As String, ByVal reply As TokenWriter)
         Dim m As Match
+        Dim defaultColumnName As String = Nothing
         If Regex.IsMatch(statement, "^(EXEC(UTE)?\s+)?sp_tableoption\b|^DBCC\s|^BACKUP\s+LOG\s", Options) Then
             ' Storage and log maintenance: nothing to do on PostgreSQL.
         ElseIf Regex.IsMatch(statement, "\bmaster\.dbo\.sysprocesses\b", Options) Then
@@ -111,10 +112,9 @@ Friend NotInheritable Class TSql
             Dim column As String = Identifier(m.Groups(4).Value)
             Run(session, String.Format("ALTER TABLE {0} ALTER COLUMN {1} SET DEFAULT {2}", table, column, Translate(m.Groups(3).Value)))
             Run(session, String.Format("COMMENT ON COLUMN {0}.{1} IS {2}", table, column, Text(Unquote(m.Groups(2).Value))))
-        ElseIf Check(statement, "^ALTER\s+TABLE\s+" & Name & "\s+DROP\s+CONSTRAINT\s+" & Name & "$", m) AndAlso DefaultColumn(session, m.Groups(1).Value, Unquote(m.Groups(2).Value)) IsNot Nothing Then
-            Dim column As String = Identifier(DefaultColumn(session, m.Groups(1).Value, Unquote(m.Groups(2).Value)))
-            Run(session, String.Format("ALTER TABLE {0} ALTER COLUMN {1} DROP DEFAULT", Identifier(m.Groups(1).Value), column))
-            Run(session, String.Format("COMMENT ON COLUMN {0}.{1} IS NULL", Identifier(m.Groups(1).Value), column))
+        ElseIf Check(statement, "^ALTER\s+TABLE\s+" & Name & "\s+DROP\s+CONSTRAINT\s+" & Name & "$", m) AndAlso DefaultColumn(session, m.Groups(1).Value, Unquote(m.Groups(2).Value), defaultColumnName) Then
+            Run(session, String.Format("ALTER TABLE {0} ALTER COLUMN {1} DROP DEFAULT", Identifier(m.Groups(1).Value), Identifier(defaultColumnName)))
+            Run(session, String.Format("COMMENT ON COLUMN {0}.{1} IS NULL", Identifier(m.Groups(1).Value), Identifier(defaultColumnName)))
         ElseIf Check(statement, "^ALTER\s+TABLE\s+" & Name & "\s+ALTER\s+COLUMN\s+" & Name & "\s+(.+?)\s+(NOT\s+NULL|NULL)$", m) Then
             Dim column As String = Identifier(m.Groups(2).Value)
             Dim columnType As String = Translate(m.Groups(3).Value)
@@ -173,12 +173,13 @@ Friend NotInheritable Class TSql
     ''' The column whose default constraint has this name: a name given by ADD CONSTRAINT ... FOR,
     ''' or the name that sysobjects shows for an unnamed default.
     ''' </summary>
-    Private Shared Function DefaultColumn(ByVal session As TdsSession, ByVal table As String, ByVal constraint As String) As String
+    Private Shared Function DefaultColumn(ByVal session As TdsSession, ByVal table As String, ByVal constraint As String, ByRef column As String) As Boolean
         Using command As New NpgsqlCommand("SELECT a.attname::text FROM pg_attrdef d JOIN pg_class t ON t.oid = d.adrelid JOIN pg_attribute a ON a.attrelid = d.adrelid AND a.attnum = d.adnum " & _
             "WHERE t.relname = @table AND lower(coalesce(col_description(d.adrelid, d.adnum), 'DF_' || t.relname || '_' || a.attname)) = lower(@constraint)", session.Database())
             command.Parameters.AddWithValue("table", Unquote(table).ToLowerInvariant())
             command.Parameters.AddWithValue("constraint", constraint)
-            Return CStr(command.ExecuteScalar())
+            column = CStr(command.ExecuteScalar())
+            Return column IsNot Nothing
         End Using
     End Function
 
