@@ -83,7 +83,7 @@ Partial Public Class DBClass
                     requiredVersion = bosVersion
                 ElseIf ApplicationName = ApplicationNameType.SeltaZoClient Then
                     requiredVersion = clientVersion
-                ElseIf ApplicationName = ApplicationNameType.SeltaZoClient Then
+                ElseIf ApplicationName = ApplicationNameType.SeltaZoDatabaseWizard Then
                     requiredVersion = "1.4.6"
                 End If
                 ' The version checks return before the table scan, so an out-of-date result is
@@ -378,6 +378,14 @@ Partial Public Class DBClass
         insertSql = ""
         If Not (IdentityInsert And SelectedDBConnectionType = DBConnectionType.MSSqlDB) Then
             insertSql = String.Format("INSERT INTO {0} SELECT * FROM {0}2", tableName)
+        Else
+            ' SQL Server takes the ids back only with IDENTITY_INSERT on and the columns named.
+            Dim columnNames As String = ""
+            For Each columnName As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(tableColumns, "\[[^\]]+\]")
+                If columnNames <> "" Then columnNames &= ", "
+                columnNames &= columnName.Value
+            Next
+            insertSql = String.Format("SET IDENTITY_INSERT {0} ON; INSERT INTO {0} ({1}) SELECT {1} FROM {0}2; SET IDENTITY_INSERT {0} OFF", tableName, columnNames)
         End If
         result = ExecuteNonQueryOnDatabase(insertSql, "", -4, -1)
         If result <> "" Then

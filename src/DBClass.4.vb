@@ -300,9 +300,11 @@ UpdateFailed:
         ' before any update runs.
         If SelectedDBConnectionType = DBConnectionType.JetDB Then
             If Not (File.Exists(JetDBPath)) Then
+                SavedPointer.RestorePointer()
                 Return String.Format("The database file was not found - {0}", JetDBPath)
             End If
         ElseIf SelectedDBConnectionType <> DBConnectionType.MSSqlDB Then
+            SavedPointer.RestorePointer()
             Throw New Exception(String.Format("Unexpected SelectedDBConnectionType in UpdateDatabase.  {0}", Convert.ToInt32(SelectedDBConnectionType)))
         End If
 
@@ -311,6 +313,7 @@ UpdateFailed:
         If GeneralFuncs.IsNewerVersion("1.4.5", "1.4.6") <> IsNewerVersionType.Newer Then
             strErrMsg = UpdateTimePortraitDB1_4_5(theAddProgressItemCallBack, theUpdateProgressItemCallBack)
             If strErrMsg <> "" Then
+                SavedPointer.RestorePointer()
                 Return strErrMsg
             End If
         End If
@@ -318,6 +321,7 @@ UpdateFailed:
         If GeneralFuncs.IsNewerVersion("1.4.6", "1.4.6") <> IsNewerVersionType.Newer Then
             strErrMsg = UpdateTimePortraitDB1_4_6(theAddProgressItemCallBack, theUpdateProgressItemCallBack)
             If strErrMsg <> "" Then
+                SavedPointer.RestorePointer()
                 Return strErrMsg
             End If
 
@@ -334,6 +338,7 @@ UpdateFailed:
 
                 strErrMsg = ExecuteNonQueryOnDatabase("DBCC SHRINKFILE (1)", "", -4, -1)
                 If strErrMsg <> "" Then
+                    SavedPointer.RestorePointer()
                     Return strErrMsg
                 End If
 
@@ -341,11 +346,13 @@ UpdateFailed:
                 ' stays one identifier. A null name becomes empty.
                 strErrMsg = ExecuteNonQueryOnDatabase("BACKUP LOG [" & If(MSSqlDatabase, "").Replace("]", "]]") & "] WITH TRUNCATE_ONLY", "", -4, -1)
                 If strErrMsg <> "" Then
+                    SavedPointer.RestorePointer()
                     Return strErrMsg
                 End If
 
                 strErrMsg = ExecuteNonQueryOnDatabase("DBCC SHRINKFILE (2)", "", -4, -1)
                 If strErrMsg <> "" Then
+                    SavedPointer.RestorePointer()
                     Return strErrMsg
                 End If
             End If

@@ -272,7 +272,7 @@ Partial Public Class DBClass
                 Dim User As String
                 Dim Password As String
 
-                If Not MSSQLAuthenticationDBASameAsUser Then
+                If MSSQLAuthenticationDBASameAsUser Then
                     ' The credentials for the user are to be used
                     MSSQLAuthentication = MSSQLAuthenticationUser
                     User = MSSQLUserIDUser
@@ -856,7 +856,7 @@ Partial Public Class DBClass
             ReturnString = Me.ExecuteNonQueryOnDatabase("CREATE DATABASE [" & Replace(MSSqlDatabase, "]", "]]") & "]", "Master")
         ElseIf SelectedDBConnectionType = DBConnectionType.JetDB Then
             Dim strPassword As String
-            If JetDBPassword = "" Then
+            If JetDBPassword = "" OrElse JetDBPassword = "$$$NOTSET$$$" Then
                 strPassword = ""
             Else
                 ' The password clause is added only when a Jet password is set. Otherwise the file

@@ -1,7 +1,7 @@
 Public Enum ApplicationNameType As Integer
     SeltaZoBOS = 0
     SeltaZoClient = 1
-    SeltaZoDatabaseWizard = 1
+    SeltaZoDatabaseWizard = 2
 End Enum
 
 Public Enum DBConnectionType As Integer

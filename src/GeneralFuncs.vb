@@ -87,7 +87,7 @@ Public Module GeneralFuncs
     End Function
 
     Public Function SetListIndex(ByRef lst As System.Windows.Forms.ComboBox, ByVal NewIndex As Integer) As Integer
-        SetListIndex(CType(lst, System.Windows.Forms.Control), NewIndex)
+        Return SetListIndex(CType(lst, System.Windows.Forms.Control), NewIndex)
     End Function
 
     Public Function SetComboIndexByListValuePreciseNonCaseSensitive(ByRef lst As System.Windows.Forms.ComboBox, ByVal NewListValue As String, Optional ByRef SetListIndex As Integer = 0) As Boolean
@@ -243,6 +243,7 @@ Public Module GeneralFuncs
     End Function
     Public Function GetServerList(ByVal serverType As Integer, Optional ByRef ErrorDescription As String = "") As String()
         Dim DestinaTion As Integer
+        Dim entryAddress As Integer
         Dim dStr As String
         Dim AllServers() As String
         Dim nLoop As Integer, BufByte As Integer, numserver As Integer
@@ -251,10 +252,11 @@ Public Module GeneralFuncs
 
         Try
             NetServerEnum(0, 101, DestinaTion, -1, BufByte, numserver, serverType, dStr, 0)
+            entryAddress = DestinaTion
             For nLoop = 0 To BufByte - 1
-                test = New IntPtr(DestinaTion)
+                test = New IntPtr(entryAddress)
                 tServer = Marshal.PtrToStructure(test, GetType(ServerInfo))
-                DestinaTion += Len(tServer)
+                entryAddress += Marshal.SizeOf(tServer)
 
                 If Not IsArray(AllServers) Then
                     ReDim AllServers(0)
@@ -306,6 +308,7 @@ Public Module GeneralFuncs
             myReader = mySQLCmd.ExecuteReader
         Catch ex As Exception
             MessageBox.Show("Error reading database list from SQL Server - " & ex.Message, ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            mySQLConnection.Close()
             Exit Function
         End Try
         If myReader.HasRows Then
@@ -380,6 +383,7 @@ End Module
 Public Class ExtractIcon
 
     Private Declare Auto Function SHGetFileInfo Lib "shell32" (ByVal pszPath As String, ByVal dwFileAttributes As Integer, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Integer, ByVal uFlagsn As SHGFI) As Integer
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Integer
 
     Public Enum IconType
         SmallIcon = &H1
@@ -430,6 +434,9 @@ Public Class ExtractIcon
             shfi, _
             cbFileInfo, _
             Flags)
-        Return Icon.FromHandle(shfi.hIcon)
+        ' The icon is copied, so the handle that the shell made can be destroyed here.
+        Dim fileIcon As Icon = CType(Icon.FromHandle(shfi.hIcon).Clone(), Icon)
+        DestroyIcon(shfi.hIcon)
+        Return fileIcon
     End Function
 End Class

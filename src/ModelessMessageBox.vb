@@ -14,7 +14,7 @@ Public Class ModelessMessageBox
     Private o_options As MessageBoxOptions
     ''' <summary>
     ''' Records which constructor ran, so ShowMessageBox can call the MessageBox.Show overload with
-    ''' the same arguments.
+    ''' the same arguments, the owner aside.
     ''' </summary>
     Private sigNum As signatureNumber
 
@@ -81,8 +81,8 @@ Public Class ModelessMessageBox
 
     'Constructor--owner, text
     Public Sub New(ByVal owner As IWin32Window, ByVal text As String)
-        ' In the owner overloads, MessageBox.Show receives this window on the new thread, not on
-        ' the thread that created the window.
+        ' The owner's window belongs to the caller's thread, and a box shown with an owner
+        ' disables it until the box is closed, so ShowMessageBox leaves the owner out.
         sigNum = signatureNumber.sig12
         Me.o_owner = owner
         Me.s_text = text
@@ -239,17 +239,17 @@ Public Class ModelessMessageBox
             Case signatureNumber.sig06
                 MessageBox.Show(Me.s_text)
             Case signatureNumber.sig07
-                MessageBox.Show(Me.o_owner, Me.s_text, Me.s_caption, Me.o_buttons, Me.o_icon, Me.o_defaultButton, Me.o_options)
+                MessageBox.Show(Me.s_text, Me.s_caption, Me.o_buttons, Me.o_icon, Me.o_defaultButton, Me.o_options)
             Case signatureNumber.sig08
-                MessageBox.Show(Me.o_owner, Me.s_text, Me.s_caption, Me.o_buttons, Me.o_icon, Me.o_defaultButton)
+                MessageBox.Show(Me.s_text, Me.s_caption, Me.o_buttons, Me.o_icon, Me.o_defaultButton)
             Case signatureNumber.sig09
-                MessageBox.Show(Me.o_owner, Me.s_text, Me.s_caption, Me.o_buttons, Me.o_icon)
+                MessageBox.Show(Me.s_text, Me.s_caption, Me.o_buttons, Me.o_icon)
             Case signatureNumber.sig10
-                MessageBox.Show(Me.o_owner, Me.s_text, Me.s_caption, Me.o_buttons)
+                MessageBox.Show(Me.s_text, Me.s_caption, Me.o_buttons)
             Case signatureNumber.sig11
-                MessageBox.Show(Me.o_owner, Me.s_text, Me.s_caption)
+                MessageBox.Show(Me.s_text, Me.s_caption)
             Case signatureNumber.sig12
-                MessageBox.Show(Me.o_owner, Me.s_text)
+                MessageBox.Show(Me.s_text)
         End Select
     End Sub
 

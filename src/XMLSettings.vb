@@ -209,8 +209,9 @@ Public Class XMLSettings
 	End Function
 
 	''' <summary>
-	''' The value is read as text. If GeneralFuncs.IsNumeric rejects it under allowedNumberStyles,
-	''' DefaultValue is returned. For example, "12" gives 12 and "abc" gives the default.
+	''' The value is read as text. If GeneralFuncs.IsNumeric rejects it under allowedNumberStyles, or
+	''' it is no Int32 under them, DefaultValue is returned. For example, "12" gives 12 and "abc" gives
+	''' the default.
 	''' </summary>
 	Public Overloads Function GetSetting( _
 			ByVal SectionName As String _
@@ -273,8 +274,9 @@ Public Class XMLSettings
 		End Try
 	End Sub
 	Private Sub LoadXMLFile(ByRef ex As Exception)
+		Dim theXmlTextReader As XmlTextReader
 		Try
-			Dim theXmlTextReader As New XmlTextReader(XMLFileName)
+			theXmlTextReader = New XmlTextReader(XMLFileName)
 			' With no resolver, the reader does not fetch external DTDs or entities referenced by
 			' the file.
 			theXmlTextReader.XmlResolver = Nothing
@@ -283,6 +285,7 @@ Public Class XMLSettings
 			theXmlTextReader.Close()
 			theXmlTextReader = Nothing
 		Catch ExpThrown As Exception
+			If Not IsNothing(theXmlTextReader) Then theXmlTextReader.Close()
 			Try
 				Throw New Exception("LoadXMLFile - Error loading XML file (" & XMLFileName & "): ", ExpThrown)
 			Catch ex2 As Exception
@@ -307,10 +310,9 @@ Public Class XMLSettings
 		Dim theKeyNode As XmlNode
 
 		Try
-			' Names match case-insensitively. The stored name is folded to upper case for ASCII
-			' a-z only, and the argument with ToUpper, so "database" finds a section named
-			' "DataBase".
-			theSectionNode = theXMLDocument.SelectSingleNode("//Section[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')='" + SectionName.ToUpper + "']")
+			' Names match case-insensitively. The stored name and the argument are both folded to
+			' upper case for ASCII a-z only, so "database" finds a section named "DataBase".
+			theSectionNode = theXMLDocument.SelectSingleNode("//Section[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')=translate('" + SectionName + "', 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')]")
 			If IsNothing(theSectionNode) Then Return True
 			If KeyName = "" Then
 				' Remove the section node from the root
@@ -320,7 +322,7 @@ Public Class XMLSettings
 			Else
 				' descendant:: also searches nested elements. Only the first match in document
 				' order is removed.
-				theKeyNode = theSectionNode.SelectSingleNode("descendant::Key[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')='" + KeyName.ToUpper + "']")
+				theKeyNode = theSectionNode.SelectSingleNode("descendant::Key[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')=translate('" + KeyName + "', 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')]")
 				If IsNothing(theKeyNode) Then Return True
 				theSectionNode.RemoveChild(theKeyNode)
 			End If
@@ -379,8 +381,9 @@ Public Class XMLSettings
 			, strTDESKey _
 			, KeyNameWasFound _
 			)
-		If GeneralFuncs.IsNumeric(theReturnValue, allowedNumberStyles) Then
-			Return Convert.ToInt32(theReturnValue)
+		Dim theNumber As Integer
+		If GeneralFuncs.IsNumeric(theReturnValue, allowedNumberStyles) AndAlso Int32.TryParse(theReturnValue, allowedNumberStyles, System.Globalization.NumberFormatInfo.InvariantInfo, theNumber) Then
+			Return theNumber
 		Else
 			Return DefaultValue
 		End If
@@ -405,9 +408,9 @@ Public Class XMLSettings
 
 		KeyNameWasFound = False
 		Try
-			theSectionNode = theXMLDocument.SelectSingleNode("//Section[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')='" + SectionName.ToUpper + "']")
+			theSectionNode = theXMLDocument.SelectSingleNode("//Section[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')=translate('" + SectionName + "', 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')]")
 			If Not IsNothing(theSectionNode) Then
-				theKeyNode = theSectionNode.SelectSingleNode("descendant::Key[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')='" + KeyName.ToUpper + "']")
+				theKeyNode = theSectionNode.SelectSingleNode("descendant::Key[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')=translate('" + KeyName + "', 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')]")
 				If Not IsNothing(theKeyNode) Then
 					KeyNameWasFound = True
 					' A Key without a Value attribute throws here. The Catch below then shows the
@@ -418,9 +421,11 @@ Public Class XMLSettings
 						theReturnValue = GeneralFuncs.DecryptStringTripleDES(theReturnValue, strTDESKey, ex)
 						If Not IsNothing(ex) Then
 
-							' Removing the undecryptable entry makes the next read fall back to
+							' This read and, once the entry is removed, the next read fall back to
 							' the default. The delete runs with SilentErrors True, so it shows no
 							' message box of its own.
+							theReturnValue = DefaultValue
+							KeyNameWasFound = False
 							If DeleteKeyFunc(SectionName, KeyName, True, ex2) Then
 								Msg = "Settings key """ + SectionName + " / " + KeyName + """ could not be decrypted, and was deleted." + "  The decryption error was - " + ex.GetType.ToString + ": " + ex.Message
 							Else
@@ -494,7 +499,7 @@ Public Class XMLSettings
 		End If
 
 		' ### Retrieve the Section node
-		theSectionNode = theXMLDocument.SelectSingleNode("//Section[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')='" + SectionName.ToUpper + "']")
+		theSectionNode = theXMLDocument.SelectSingleNode("//Section[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')=translate('" + SectionName + "', 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')]")
 
 		' ### If the Section node does not exist, create it
 		If IsNothing(theSectionNode) Then
@@ -529,7 +534,7 @@ Public Class XMLSettings
 		End If
 
 		' ### Retrieve the Key node
-		theKeyNode = theSectionNode.SelectSingleNode("descendant::Key[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')='" + KeyName.ToUpper + "']")
+		theKeyNode = theSectionNode.SelectSingleNode("descendant::Key[translate(@Name, 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')=translate('" + KeyName + "', 'abcdefghijklmnopqrstuvwxyz','ABCDEFGHIJKLMNOPQRSTUVWXYZ')]")
 
 		' ### Encrypt the value if required
 		If IsEncrypted Then
@@ -541,6 +546,14 @@ Public Class XMLSettings
 				Msg = "SaveSetting - Error Encrypting XML Settings Value: " + ex2.ToString
 				Ex = ex2
 				If Not SilentErrors Then MsgBox(Msg)
+				' Nothing is saved: the reload drops a section that was just added in memory.
+				LoadXMLFile(LoadEx)
+				If Not IsNothing(LoadEx) Then
+					Msg = Msg + ControlChars.CrLf + ControlChars.CrLf + LoadEx.ToString
+					Ex = LoadEx
+					If Not SilentErrors Then MsgBox(LoadEx.ToString)
+				End If
+				Throw New Exception(Msg, Ex)
 			End If
 		End If
 

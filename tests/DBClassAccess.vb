@@ -20,7 +20,7 @@ Friend Module DBClassAccess
         item.theSuccess = success
     End Sub
 
-    Private Function CallPrivate(ByVal db As DBClass, ByVal name As String, ByVal args() As Object) As Object
+    Friend Function CallPrivate(ByVal db As DBClass, ByVal name As String, ByVal args() As Object) As Object
         Return GetType(DBClass).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(db, args)
     End Function
 
@@ -101,7 +101,7 @@ Friend Module DBClassAccess
 
     Friend Function State(ByVal db As DBClass, Optional ByRef errorDescription As String = "") As DatabaseStateType
         Dim populatedTable As Integer
-        Return db.DatabaseState(ApplicationNameType.SeltaZoDatabaseWizard, "1.0.42.0", populatedTable, errorDescription)
+        Return db.DatabaseState(ApplicationNameType.SeltaZoDatabaseWizard, GetType(DatabaseWizard).Assembly.GetName().Version.ToString(), populatedTable, errorDescription)
     End Function
 
 End Module

@@ -27,6 +27,25 @@ Public Class JetDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub DatabaseCreatedWithNoPasswordSetOpensWithoutOne()
+        Dim fileName As String = TempFile("nopassword.mdb")
+        Dim db As New DBClass
+        db.SelectedDBConnectionType = DBConnectionType.JetDB
+        db.JetDBPath = fileName
+        CreateNew(db)
+        Assert.Equal(DatabaseStateType.DatabaseAlmostEmpty, State(JetDB(fileName)))
+    End Sub
+
+    <Fact>
+    Public Sub OnlyTheWizardNeedsAVersionAsNewAsTheDatabase()
+        Dim db As DBClass = JetDB(TempFile("versions.mdb"))
+        CreateNew(db)
+        Dim populatedTable As Integer
+        Assert.Equal(DatabaseStateType.ApplicationOutOfDate, db.DatabaseState(ApplicationNameType.SeltaZoDatabaseWizard, "1.4.5", populatedTable, ""))
+        Assert.Equal(DatabaseStateType.DatabaseAlmostEmpty, db.DatabaseState(ApplicationNameType.SeltaZoClient, "1.4.5", populatedTable, ""))
+    End Sub
+
+    <Fact>
     Public Sub BackupRestoreAndDrop()
         Dim fileName As String = TempFile("backedup.mdb")
         Dim db As DBClass = JetDB(fileName)

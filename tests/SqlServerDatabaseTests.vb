@@ -45,6 +45,34 @@ Public Class SqlServerDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub RecreateTableKeepsTheIdsOfAnIdentityTable()
+        Dim db As DBClass = SqlDB(NewDatabaseName())
+        Assert.Equal("", db.SQLCreateDatabase(AddItem, UpdateItem, True))
+        Const columns As String = "[Sample_ID] int IDENTITY(1,1) NOT NULL, [SampleName] nvarchar (50) NULL"
+        Execute(db, "CREATE TABLE tableExample (" & columns & ")")
+        Execute(db, "INSERT INTO tableExample (SampleName) VALUES ('one')")
+        Execute(db, "INSERT INTO tableExample (SampleName) VALUES ('two')")
+        Execute(db, "DELETE FROM tableExample WHERE Sample_ID = 1")
+        Assert.Equal("", CallPrivate(db, "RecreateTable", New Object() {"tableExample", True, columns}))
+        Dim rows As DataTable = Query(db, "SELECT Sample_ID, SampleName FROM tableExample")
+        Assert.Equal(1, rows.Rows.Count)
+        Assert.Equal(2, Convert.ToInt32(rows.Rows(0)(0)))
+        Assert.Equal("", db.SQLDropDatabase())
+    End Sub
+
+    <Fact>
+    Public Sub SameAuthenticationForTheDBAUsesTheUsersLogin()
+        Dim db As New DBClass
+        db.SelectedDBConnectionType = DBConnectionType.MSSqlDB
+        db.MSSqlServer = "127.0.0.1"
+        db.MSSqlDatabase = NewDatabaseName()
+        db.MSSQLAuthenticationUser = MSSQLAuthenticationType.SQLServer
+        db.MSSQLUserIDUser = "wizard"
+        db.MSSQLPasswordUser = "wizard"
+        Assert.False(db.DatabaseExists())
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsAConnectionErrorWithTheServersMessage()
         Dim errorDescription As String = ""
         Assert.Equal(DatabaseStateType.DatabaseConnectionError, State(SqlDB("master", "wrong"), errorDescription))

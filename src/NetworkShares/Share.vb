@@ -100,10 +100,11 @@ Public Class Share
 	''' <summary> Determine if a path (relative or absolute) matches this share. The path must be the same as the share path or be a subdirectory in order to match. </summary>
 	''' <param name="path"> Relative or absolute. </param>
 	Public Function MatchesPath(ByVal path As String) As Boolean
-		' An empty or Nothing path matches every share. The test is a lower-cased prefix check, so
-		' share path "C:\Data" matches "c:\data\logs" and also "C:\Database".
+		' An empty or Nothing path matches every share. The test ignores case, so share path
+		' "C:\Data" matches "c:\data\logs" but not "C:\Database".
 		If IsNothing(path) OrElse path.Length = 0 Then Return True
-		Return path.ToLower.StartsWith(_path.ToLower)
+		Dim folder As String = _path.ToLower.TrimEnd("\"c)
+		Return path.ToLower = folder OrElse path.ToLower.StartsWith(folder & "\")
 	End Function
 
 End Class
