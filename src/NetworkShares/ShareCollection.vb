@@ -43,19 +43,14 @@ Public Class ShareCollection
 	Public Shared Function PathToUnc(ByVal fileName As String) As String
 		Dim bestShare As Share = Nothing
 		For Each aShare As Share In LocalShares()
-			If aShare.IsFileSystem AndAlso aShare.MatchesPath(fileName) AndAlso IsUnder(fileName, aShare.Path) Then
+			If aShare.IsFileSystem AndAlso aShare.MatchesPath(fileName) Then
 				If bestShare Is Nothing OrElse aShare.Path.Length > bestShare.Path.Length Then bestShare = aShare
 			End If
 		Next
 		If bestShare Is Nothing Then Return fileName
-		Dim rest As String = fileName.Substring(bestShare.Path.Length).TrimStart("\"c)
+		Dim rest As String = fileName.Substring(bestShare.Path.TrimEnd("\"c).Length).TrimStart("\"c)
 		If rest = "" Then Return bestShare.ToString()
 		Return bestShare.ToString() & "\" & rest
-	End Function
-
-	Private Shared Function IsUnder(ByVal fileName As String, ByVal folder As String) As Boolean
-		If folder Is Nothing OrElse folder.Length = 0 Then Return False
-		Return fileName.Length = folder.Length OrElse folder.EndsWith("\") OrElse fileName.Chars(folder.Length) = "\"c
 	End Function
 
 	Private Shared Function LocalShares() As ArrayList
