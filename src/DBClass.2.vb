@@ -375,7 +375,6 @@ Partial Public Class DBClass
             Return result
         End If
 
-        insertSql = ""
         If Not (IdentityInsert And SelectedDBConnectionType = DBConnectionType.MSSqlDB) Then
             insertSql = String.Format("INSERT INTO {0} SELECT * FROM {0}2", tableName)
         Else

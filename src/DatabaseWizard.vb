@@ -363,11 +363,8 @@ Partial Public Class DatabaseWizard
 				theDBClass.MSSQLAuthenticationUser = AuthenticationOf(radAuthSQLUser)
 				theDBClass.MSSQLUserIDUser = txtAuthUIDUser.Text.Trim
 				theDBClass.MSSQLPasswordUser = txtAuthPWDUser.Text
-				If chkSameAuth.Checked Then
-					theDBClass.MSSQLAuthenticationDBA = theDBClass.MSSQLAuthenticationUser
-					theDBClass.MSSQLUserIDDBA = theDBClass.MSSQLUserIDUser
-					theDBClass.MSSQLPasswordDBA = theDBClass.MSSQLPasswordUser
-				Else
+				' With chkSameAuth, DBClass connects with the user's credentials alone.
+				If Not chkSameAuth.Checked Then
 					theDBClass.MSSQLAuthenticationDBA = AuthenticationOf(radAuthSQLDBA)
 					theDBClass.MSSQLUserIDDBA = txtAuthUIDDBA.Text.Trim
 					theDBClass.MSSQLPasswordDBA = txtAuthPWDDBA.Text
