@@ -50,11 +50,11 @@ Partial Public Class DBClass
         SQLCreateDatabase(theAddProgressItemCallBack, theUpdateProgressItemCallBack, True)
 
         'create the database and load it with default data.
-        Dim aProgItem As ProgressItem = CType(theAddProgressItemCallBack.Invoke("      Creating database tables", ProgressItem.ProgressStatus.Working), ProgressItem)
+        Dim aProgItem As ProgressItem = theAddProgressItemCallBack.Invoke("      Creating database tables", ProgressItem.ProgressStatus.Working)
 
 
         'call the version specific createtimeportraitDB
-        CreateDatabase = CStr(theCreateTimePortraitDBVersionSpecific.Invoke(BOSUserFirstName, BOSUserLastName, BOSUserUserName, DefaultWindowsDomain, DefaultEmailDomain, DefaultSMTPServer))
+        CreateDatabase = theCreateTimePortraitDBVersionSpecific.Invoke(BOSUserFirstName, BOSUserLastName, BOSUserUserName, DefaultWindowsDomain, DefaultEmailDomain, DefaultSMTPServer)
 
         ' An empty string is the only success result; any other text is the error message returned
         ' to the caller.

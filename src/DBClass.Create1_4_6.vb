@@ -279,7 +279,7 @@ Partial Public Class DBClass
               "(" & _
               "[Cat_ID] int IDENTITY(-1,1) CONSTRAINT pk_Cat" & i.ToString & " PRIMARY KEY, " & _
               "[ShortName] nvarchar (50) NOT NULL CONSTRAINT uq_Cat" & i.ToString & "_ShortName UNIQUE, " & _
-              "[LongName] nvarchar (50) NOT NULL" & "" & ")", "")
+              "[LongName] nvarchar (50) NOT NULL)", "")
             ' The loop bound fixes how many category levels exist. Each level i gets tableCat<i>,
             ' tableTaskCat<i> and tableWorkItemCat<i>. Example: i = 3 gives tableCat3,
             ' tableTaskCat3 and tableWorkItemCat3.

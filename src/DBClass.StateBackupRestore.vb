@@ -155,7 +155,6 @@ Partial Public Class DBClass
     ''' </summary>
     Friend Function BackupDatabase(ByVal DBBakLocation As String) As String
         Dim result As String = "Unknown Error in BackupDatabase method"
-        Dim ex As Exception
 
         If SelectedDBConnectionType = DBConnectionType.MSSqlDB Then
             ' Doubling "]" and "'" keeps the database name a valid bracketed identifier and the
@@ -176,8 +175,7 @@ Partial Public Class DBClass
                         Exit Try
                     End If
                     result = ""
-                Catch exCopy As Exception
-                    ex = exCopy
+                Catch ex As Exception
                     result = String.Format("Couldn't copy MDB file ({0}) to backup location ({1}) - {2}", JetDBPath, DBBakLocation, ex.Message)
                     GeneralFuncs.LogEvent(result, "")
                     GeneralFuncs.LogEvent(ex, False, "")
@@ -200,12 +198,10 @@ Partial Public Class DBClass
         Dim dt As DataTable
         Dim sql As String
         Dim rowIndex As Integer
-        Dim ex As Exception
         Dim promptTime As Integer
         Dim answer As DialogResult
 
         If SelectedDBConnectionType = DBConnectionType.MSSqlDB Then
-            dt = New DataTable
             sql = String.Format("SELECT spid, uid=rtrim(loginame), Program_name=rtrim(Program_name), dbname=db_name(dbid), status=rtrim(status) FROM   master.dbo.sysprocesses WHERE db_name(master.dbo.sysprocesses.dbid) = '{0}' AND spid > 50", MSSqlDatabase.Replace("'", "''"))
             dt = GetDataTableFromDatabase(sql, result, "Master")
             GeneralFuncs.LogEvent(String.Format("KillSleepingProcessesInSQLConnectionPool - {0} Processes found for DB {1}", dt.Rows.Count, MSSqlDatabase), "")
@@ -242,8 +238,7 @@ Partial Public Class DBClass
                 Try
                     File.Delete(JetDBPath.Trim().Substring(0, JetDBPath.Trim().Length - 4) & ".ldb")
                     result = ""
-                Catch exDelete As Exception
-                    ex = exDelete
+                Catch ex As Exception
                     result = String.Format("MDB database ({0}) cannot be opened exclusively because another user has it open - {1}", JetDBPath, ex.Message)
                     ' Starting 25 seconds ahead delays the first prompt until about 30 seconds
                     ' after the failure, then every 5 seconds after each Retry. The file is polled
@@ -304,7 +299,6 @@ Partial Public Class DBClass
     Friend Function RestoreDatabase(ByVal DBBakLocation As String) As String
         Dim connectionsKilled As Integer
         Dim result As String = "Unknown Error in RestoreDatabase method"
-        Dim ex As Exception
 
         If SelectedDBConnectionType = DBConnectionType.MSSqlDB Then
             result = KillSleepingProcessesInSQLConnectionPool(connectionsKilled)
@@ -330,8 +324,7 @@ Partial Public Class DBClass
                         Exit Try
                     End If
                     result = ""
-                Catch exCopy As Exception
-                    ex = exCopy
+                Catch ex As Exception
                     result = "Couldn't copy MDB file from backup location - " & ex.Message
                     GeneralFuncs.LogEvent(result, "")
                     GeneralFuncs.LogEvent(ex, False, "")

@@ -897,7 +897,7 @@ Partial Public Class DBClass
     Public Sub GetDBVersionInfo(Optional ByRef MinimumBOSVersion As String = "", Optional ByRef MinimumMSOIVersion As String = "", Optional ByRef DatabaseVersion As String = "", Optional ByRef ErrorDescription As String = "")
         ' Returns 3 values from the tableVersion database table
 
-        Dim MyDataTable As New DataTable
+        Dim MyDataTable As DataTable
         MinimumBOSVersion = ""
         MinimumMSOIVersion = ""
         DatabaseVersion = ""

@@ -248,14 +248,13 @@ Public Module GeneralFuncs
         Dim AllServers() As String
         Dim nLoop As Integer, BufByte As Integer, numserver As Integer
 
-        Dim test As IntPtr, tServer As ServerInfo
+        Dim tServer As ServerInfo
 
         Try
             NetServerEnum(0, 101, DestinaTion, -1, BufByte, numserver, serverType, dStr, 0)
             entryAddress = DestinaTion
             For nLoop = 0 To BufByte - 1
-                test = New IntPtr(entryAddress)
-                tServer = Marshal.PtrToStructure(test, GetType(ServerInfo))
+                tServer = Marshal.PtrToStructure(New IntPtr(entryAddress), GetType(ServerInfo))
                 entryAddress += Marshal.SizeOf(tServer)
 
                 If Not IsArray(AllServers) Then
@@ -271,7 +270,6 @@ Public Module GeneralFuncs
             ErrorDescription = ex.ToString
         Finally
             NetApiBufferFree(DestinaTion)
-            test = Nothing
             GC.Collect()
         End Try
     End Function

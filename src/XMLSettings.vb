@@ -469,7 +469,6 @@ Public Class XMLSettings
 		) As Boolean
 		Dim LoadEx As Exception
 		Dim Msg As String
-		Dim ReturnValue As String = ""
 		Dim theNewSectionAttribute As XmlAttribute
 		Dim theSectionNode As XmlNode
 		Dim theKeyNode As XmlNode
@@ -584,7 +583,6 @@ Public Class XMLSettings
 				Throw New Exception(Msg, Ex)
 			End Try
 		Else
-			ReturnValue = theKeyNode.Attributes("Value").Value
 			' An existing Key keeps the spelling of its Name; only Value is replaced.
 			theKeyNode.Attributes("Value").Value = Value
 		End If
