@@ -273,7 +273,7 @@ Partial Public Class DBClass
 
         '---- tableCat
         ' create category type specific tables
-        For i = 1 To 10
+        For i = 1 To MaxCategoryTypes
             'create a Category table
             brError = Me.ExecuteNonQueryOnDatabase("CREATE TABLE [tableCat" & i.ToString & "] " & _
               "(" & _

@@ -50,7 +50,7 @@ Partial Public Class DBClass
         ' Adds the ten numbered sets of category tables after the 25 fixed names, so tableCat1 is
         ' index 25, tableTaskCat1 is 26, tableWorkItemCat1 is 27 and tableCat2 is 28.
         ' ErrorPopulatedTableNumber reports these indexes.
-        For index = 1 To 10
+        For index = 1 To MaxCategoryTypes
             tableNames.Add(TableNameCatPrefix & index.ToString())
             tableNames.Add(TableNameTaskCatPrefix & index.ToString())
             tableNames.Add(TableNameWorkItemCatPrefix & index.ToString())
@@ -94,7 +94,7 @@ Partial Public Class DBClass
                 End If
                 ' A blank database version, or one older than 1.4.6, counts as out of date.
                 If strDatabaseVersion.Trim().Length > 0 Then
-                    If GeneralFuncs.IsNewerVersion(strDatabaseVersion.Trim(), "1.4.6".Trim()) = IsNewerVersionType.Older Then
+                    If GeneralFuncs.IsNewerVersion(strDatabaseVersion.Trim(), MinimumDatabaseVersion) = IsNewerVersionType.Older Then
                         Return DatabaseStateType.DatabaseOutOfDate
                     End If
                 Else

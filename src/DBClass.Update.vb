@@ -185,7 +185,7 @@ Partial Public Class DBClass
 
         Dim intLoop As Integer
         ' Ten category slots are created, but only slot 1 is registered in tableCatType below.
-        For intLoop = 1 To 10
+        For intLoop = 1 To MaxCategoryTypes
             ' IDENTITY(-1,1) gives the first two rows the ids -1 and 0. Category ids that come
             ' from the identity therefore start at 1.
             strErrMsg = ExecuteNonQueryOnDatabase("CREATE TABLE [tableCat" & intLoop.ToString & "] (" _

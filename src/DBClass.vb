@@ -867,7 +867,7 @@ Partial Public Class DBClass
             ThisAccessCatalog = New ADOX.Catalog
             Try
                 ' 4.0 represents Jet 4.0
-                ThisAccessCatalog.Create(String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Engine Type={0};Data Source={1};{2}", "5", JetDBPath, strPassword))
+                ThisAccessCatalog.Create(String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Engine Type={0};Data Source={1};{2}", JetVersion, JetDBPath, strPassword))
                 ReturnString = ""
             Catch ex As Exception
                 ReturnString = String.Format("Couldn't create MDB database ({0}) - {1}", JetDBPath, ex.Message)
