@@ -494,17 +494,17 @@ Partial Public Class DBClass
             DBConnection.ConnectionString = ConnectionString
             Try
                 ' Try to open the database connection
-                Dim GotConnection As Boolean = False
+                Dim ConnectionFailed As Boolean = False
                 Try
                     DBConnection.Open()
                 Catch ex As Exception
                     ErrorDescription = String.Format("SQL query ({0}) failed - Couldn't open database connection ({1}) - {2}", strSQL, StarOutPasswords(ConnectionString), ex.Message)
                     LogEvent(ErrorDescription, "")
                     LogEvent(ex, False, "")
-                    GotConnection = True
+                    ConnectionFailed = True
                 End Try
 
-                If Not GotConnection Then
+                If Not ConnectionFailed Then
                     ' If the connection attempt failed the skip everything else
                     DBCommand.CommandText = strSQL
                     DBCommand.Connection = DBConnection
@@ -559,17 +559,17 @@ Partial Public Class DBClass
             DBConnection.ConnectionString = ConnectionString
             Try
                 ' Try to open the database connection
-                Dim GotConnection As Boolean = False
+                Dim ConnectionFailed As Boolean = False
                 Try
                     DBConnection.Open()
                 Catch ex As Exception
                     ErrorDescription = String.Format("SQL query ({0}) failed - Couldn't open database connection ({1}) - {2}", strSQL, StarOutPasswords(ConnectionString), ex.Message)
                     LogEvent(ErrorDescription, "")
                     LogEvent(ex, False, "")
-                    GotConnection = True
+                    ConnectionFailed = True
                 End Try
 
-                If Not GotConnection Then
+                If Not ConnectionFailed Then
                     ' If the connection attempt failed the skip everything else
                     DBCommand.CommandText = strSQL
                     DBCommand.Connection = DBConnection
@@ -679,17 +679,17 @@ Partial Public Class DBClass
         dbConnection.ConnectionString = ConnectionString
         Try
             ' Try to open the database connection
-            Dim GotConnection As Boolean = False
+            Dim ConnectionFailed As Boolean = False
             Try
                 dbConnection.Open()
             Catch ex As Exception
                 ReturnValue = String.Format("SQL query ({0}) failed - Couldn't open database connection ({1}) - {2}", strSQL, StarOutPasswords(ConnectionString), ex.Message)
                 LogEvent(ReturnValue, "")
                 LogEvent(ex, False, "")
-                GotConnection = True
+                ConnectionFailed = True
             End Try
 
-            If Not GotConnection Then
+            If Not ConnectionFailed Then
                 ' If the connection attempt failed then skip everything else
                 dbCommand.CommandText = strSQL
                 dbCommand.Connection = dbConnection
@@ -831,17 +831,17 @@ Partial Public Class DBClass
         Dim ReturnString As String = "Unknown Error in SQLCreateDatabase method"
 
         ' First, drop any old database
-        Dim exhaustProgressDrop As ProgressItem
+        Dim dropProgressItem As ProgressItem
         ' DatabaseExists can throw for SQL Server, and that exception leaves this method before
         ' any progress item is added. The drop step runs only when DropExisting is true.
         If DropExisting AndAlso Me.DatabaseExists Then
-            exhaustProgressDrop = theAddProgressItemCallBack.Invoke("      Deleting existing database", ProgressItem.ProgressStatus.Working)
+            dropProgressItem = theAddProgressItemCallBack.Invoke("      Deleting existing database", ProgressItem.ProgressStatus.Working)
             ReturnString = Me.SQLDropDatabase
             If ReturnString = "" Then
-                theUpdateProgressItemCallBack.Invoke(exhaustProgressDrop, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Success)
+                theUpdateProgressItemCallBack.Invoke(dropProgressItem, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Success)
                 ReturnString = "Unknown Error in SQLCreateDatabase method (2)"
             Else
-                theUpdateProgressItemCallBack.Invoke(exhaustProgressDrop, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Failure)
+                theUpdateProgressItemCallBack.Invoke(dropProgressItem, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Failure)
                 ' A failed drop stops here, so no creation is attempted over a database that could
                 ' not be removed.
                 Return ReturnString
@@ -849,7 +849,7 @@ Partial Public Class DBClass
         End If
 
         ' Now do the work
-        Dim exhaustProgressCreate As ProgressItem = theAddProgressItemCallBack.Invoke("      Creating blank database", ProgressItem.ProgressStatus.Working)
+        Dim createProgressItem As ProgressItem = theAddProgressItemCallBack.Invoke("      Creating blank database", ProgressItem.ProgressStatus.Working)
         If SelectedDBConnectionType = DBConnectionType.MSSqlDB Then
             ' Like the drop, the creation runs from Master, with the database name quoted the same
             ' way.
@@ -880,9 +880,9 @@ Partial Public Class DBClass
         ' Whenever a creation was attempted, its progress item is closed with either success or
         ' failure, so the caller's progress list is never left showing Working.
         If ReturnString = "" Then
-            theUpdateProgressItemCallBack.Invoke(exhaustProgressCreate, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Success)
+            theUpdateProgressItemCallBack.Invoke(createProgressItem, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Success)
         Else
-            theUpdateProgressItemCallBack.Invoke(exhaustProgressCreate, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Failure)
+            theUpdateProgressItemCallBack.Invoke(createProgressItem, "$$$NOTSET$$$", ProgressItem.ProgressStatus.Failure)
         End If
         Return ReturnString
 

@@ -91,14 +91,14 @@ Public Module GeneralFuncs
     End Function
 
     Public Function SetComboIndexByListValuePreciseNonCaseSensitive(ByRef lst As System.Windows.Forms.ComboBox, ByVal NewListValue As String, Optional ByRef SetListIndex As Integer = 0) As Boolean
-        Dim myccounter As Integer
+        Dim myCounter As Integer
         Dim myListVal As Object
         SetComboIndexByListValuePreciseNonCaseSensitive = False
         If lst.Items.Count > 0 Then
-            For myccounter = 0 To lst.Items.Count - 1
-                myListVal = lst.Items(myccounter)
+            For myCounter = 0 To lst.Items.Count - 1
+                myListVal = lst.Items(myCounter)
                 If myListVal.ToString.ToLower = NewListValue.ToLower Then
-                    GeneralFuncs.SetListIndex(lst, myccounter)
+                    GeneralFuncs.SetListIndex(lst, myCounter)
                     SetComboIndexByListValuePreciseNonCaseSensitive = True
                     Exit For
                 End If
@@ -160,35 +160,35 @@ Public Module GeneralFuncs
     Public Function IsNewerVersion(ByVal strNewer As String, ByVal strOlder As String) As IsNewerVersionType
         Dim newerParts() As String
         Dim olderParts() As String
-        Dim counterchar As Integer
+        Dim partIndex As Integer
         IsNewerVersion = IsNewerVersionType.Same
 
         newerParts = strNewer.Split("."c)
         olderParts = strOlder.Split("."c)
         If olderParts.GetUpperBound(0) < newerParts.GetUpperBound(0) Then
-            counterchar = olderParts.GetUpperBound(0) + 1
+            partIndex = olderParts.GetUpperBound(0) + 1
             ReDim Preserve olderParts(newerParts.GetUpperBound(0))
-            For counterchar = counterchar To olderParts.GetUpperBound(0)
-                olderParts(counterchar) = "0"
+            For partIndex = partIndex To olderParts.GetUpperBound(0)
+                olderParts(partIndex) = "0"
             Next
         ElseIf olderParts.GetUpperBound(0) > newerParts.GetUpperBound(0) Then
-            counterchar = newerParts.GetUpperBound(0) + 1
+            partIndex = newerParts.GetUpperBound(0) + 1
             ReDim Preserve newerParts(olderParts.GetUpperBound(0))
-            For counterchar = counterchar To newerParts.GetUpperBound(0)
-                newerParts(counterchar) = "0"
+            For partIndex = partIndex To newerParts.GetUpperBound(0)
+                newerParts(partIndex) = "0"
             Next
         End If
-        counterchar = 0
+        partIndex = 0
         Do
-            If IsNumeric(newerParts(counterchar), System.Globalization.NumberStyles.None) And IsNumeric(olderParts(counterchar), System.Globalization.NumberStyles.None) Then
-                If Convert.ToInt32(newerParts(counterchar)) > Convert.ToInt32(olderParts(counterchar)) Then
+            If IsNumeric(newerParts(partIndex), System.Globalization.NumberStyles.None) And IsNumeric(olderParts(partIndex), System.Globalization.NumberStyles.None) Then
+                If Convert.ToInt32(newerParts(partIndex)) > Convert.ToInt32(olderParts(partIndex)) Then
                     IsNewerVersion = IsNewerVersionType.Newer
-                ElseIf Convert.ToInt32(newerParts(counterchar)) < Convert.ToInt32(olderParts(counterchar)) Then
+                ElseIf Convert.ToInt32(newerParts(partIndex)) < Convert.ToInt32(olderParts(partIndex)) Then
                     IsNewerVersion = IsNewerVersionType.Older
                 End If
             End If
-            counterchar += 1
-        Loop Until IsNewerVersion <> IsNewerVersionType.Same Or counterchar > olderParts.GetUpperBound(0)
+            partIndex += 1
+        Loop Until IsNewerVersion <> IsNewerVersionType.Same Or partIndex > olderParts.GetUpperBound(0)
     End Function
 
     Public Function IsNumeric(ByVal s As String, ByVal style As System.Globalization.NumberStyles) As Boolean
@@ -242,7 +242,7 @@ Public Module GeneralFuncs
         Return GetServerList(SV_TYPE_SQLSERVER, ErrorDescription)
     End Function
     Public Function GetServerList(ByVal serverType As Integer, Optional ByRef ErrorDescription As String = "") As String()
-        Dim DestinaTion As Integer
+        Dim bufferAddress As Integer
         Dim entryAddress As Integer
         Dim dStr As String
         Dim AllServers() As String
@@ -251,8 +251,8 @@ Public Module GeneralFuncs
         Dim tServer As ServerInfo
 
         Try
-            NetServerEnum(0, 101, DestinaTion, -1, BufByte, numserver, serverType, dStr, 0)
-            entryAddress = DestinaTion
+            NetServerEnum(0, 101, bufferAddress, -1, BufByte, numserver, serverType, dStr, 0)
+            entryAddress = bufferAddress
             For nLoop = 0 To BufByte - 1
                 tServer = Marshal.PtrToStructure(New IntPtr(entryAddress), GetType(ServerInfo))
                 entryAddress += Marshal.SizeOf(tServer)
@@ -269,7 +269,7 @@ Public Module GeneralFuncs
         Catch ex As Exception
             ErrorDescription = ex.ToString
         Finally
-            NetApiBufferFree(DestinaTion)
+            NetApiBufferFree(bufferAddress)
             GC.Collect()
         End Try
     End Function

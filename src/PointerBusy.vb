@@ -22,19 +22,19 @@ Public Class PointerBusy
 	End Sub
 	' ----------------------------------------------------------------------
 	' ----------------------------------------------------------------------
-	Private Sub Class_Initialize_Renamed()
+	Private Sub Class_Initialize()
 		originalPointer = Current
-	End Sub ' Class_Initialize_Renamed
+	End Sub ' Class_Initialize
 	' ----------------------------------------------------------------------
 	Public Sub New()
 		MyBase.New()
-		Class_Initialize_Renamed()
+		Class_Initialize()
 	End Sub
 
 	' ----------------------------------------------------------------------
-	Private Sub Class_Terminate_Renamed()
+	Private Sub Class_Terminate()
 		RestorePointer()
-	End Sub ' Class_Terminate_Renamed
+	End Sub ' Class_Terminate
 	' ----------------------------------------------------------------------
 
 End Class

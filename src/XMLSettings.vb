@@ -469,11 +469,11 @@ Public Class XMLSettings
 		) As Boolean
 		Dim LoadEx As Exception
 		Dim Msg As String
-		Dim theNewSectionAttribute As XmlAttribute
+		Dim theNewAttribute As XmlAttribute
 		Dim theSectionNode As XmlNode
 		Dim theKeyNode As XmlNode
 		Dim theNewKeyNode As XmlNode
-		Dim theNewSectionNode As XmlNode
+		Dim theRootNode As XmlNode
 
 
 		Try ' #########################################################
@@ -507,13 +507,13 @@ Public Class XMLSettings
 				' first spelling saved is the one kept.
 				theSectionNode = theXMLDocument.CreateNode(XmlNodeType.Element, "Section", "")
 
-				theNewSectionAttribute = theXMLDocument.CreateAttribute("Name")
-				theNewSectionAttribute.Value = SectionName
+				theNewAttribute = theXMLDocument.CreateAttribute("Name")
+				theNewAttribute.Value = SectionName
 
-				theSectionNode.Attributes.SetNamedItem(theNewSectionAttribute)
+				theSectionNode.Attributes.SetNamedItem(theNewAttribute)
 
-				theNewSectionNode = theXMLDocument.DocumentElement
-				theNewSectionNode.AppendChild(theSectionNode)
+				theRootNode = theXMLDocument.DocumentElement
+				theRootNode.AppendChild(theSectionNode)
 
 			Catch ExpThrown As Exception
 
@@ -560,12 +560,12 @@ Public Class XMLSettings
 		If IsNothing(theKeyNode) Then
 			Try
 				theKeyNode = theXMLDocument.CreateNode(XmlNodeType.Element, "Key", "")
-				theNewSectionAttribute = theXMLDocument.CreateAttribute("Name")
-				theNewSectionAttribute.Value = KeyName
-				theKeyNode.Attributes.SetNamedItem(theNewSectionAttribute)
-				theNewSectionAttribute = theXMLDocument.CreateAttribute("Value")
-				theNewSectionAttribute.Value = Value
-				theKeyNode.Attributes.SetNamedItem(theNewSectionAttribute)
+				theNewAttribute = theXMLDocument.CreateAttribute("Name")
+				theNewAttribute.Value = KeyName
+				theKeyNode.Attributes.SetNamedItem(theNewAttribute)
+				theNewAttribute = theXMLDocument.CreateAttribute("Value")
+				theNewAttribute.Value = Value
+				theKeyNode.Attributes.SetNamedItem(theNewAttribute)
 
 				theSectionNode.AppendChild(theKeyNode)
 			Catch ExpThrown As Exception
@@ -607,10 +607,10 @@ Public Class XMLSettings
 			End If
 			Throw New Exception(Msg, Ex)
 		End Try
-		theNewSectionAttribute = Nothing
+		theNewAttribute = Nothing
 		theKeyNode = Nothing
 		theSectionNode = Nothing
-		theNewSectionNode = Nothing
+		theRootNode = Nothing
 
 		' True is reached only after the file has been written.
 		Return True
